@@ -4,8 +4,8 @@ Public Class ControlTests
         Dim c As New HorizontalProgressOverlayControl With {.ProgressPercent = percent, .CurrentFileName = name, .BarBackImage = back, .BarForeImage = fore, .Size = New Size(250, 60)}
         Dim parent As New Panel With {.BackColor = Color.Maroon}
         parent.Controls.Add(c)
-        Dim bmp As New Bitmap(250, 60)
-        c.DrawToBitmap(bmp, New Rectangle(0, 0, 250, 60))
+        Dim bmp As New Bitmap(c.Width, c.Height)
+        c.DrawToBitmap(bmp, c.ClientRectangle)
         Return bmp
     End Function
 
@@ -50,8 +50,9 @@ Public Class ControlTests
     <Fact>
     Public Sub FileNameIsDrawnOnOneLineUnderTheBarOrNotAtAll()
         Dim bmp = Render(100, "file.txt")
-        Assert.Equal(LightPixels(bmp, 0), LightPixels(bmp, 20))
-        Assert.True(LightPixels(bmp, 20) > 0)
+        Dim underBar As Integer = LightPixels(bmp, 20)
+        Assert.Equal(LightPixels(bmp, 0), underBar)
+        Assert.True(underBar > 0)
         Assert.Equal(0, LightPixels(Render(0, String.Join(" ", Enumerable.Repeat("a long folder name", 20))), 35))
         Assert.Equal(0, LightPixels(Render(0, Nothing), 0))
         Assert.Equal(0, LightPixels(Render(0), 0))
