@@ -68,7 +68,7 @@ Friend Class HorizontalProgressOverlayControl
                 ' Crops the foreground image to the filled share of its own width rather than
                 ' squeezing it all in, so it stays aligned with the background. Example: a 200 px
                 ' image on a 400 px bar filled 100 px gives srcW = 50.
-                Dim srcW As Integer = CInt(Math.Max(1, Math.Floor(CDbl(BarForeImage.Width * fillW) / barW)))
+                Dim srcW As Integer = CInt(Math.Max(1, Math.Floor(BarForeImage.Width * fillW / barW)))
                 Dim srcRect As New Rectangle(0, 0, srcW, BarForeImage.Height)
                 Dim dstRect As New Rectangle(barX, barY, fillW, barH)
                 g.DrawImage(BarForeImage, dstRect, srcRect, GraphicsUnit.Pixel)
